@@ -79,7 +79,7 @@ Public Class Beaker1
         End Get
         Set(ByVal value As Boolean)
             SetValue(LockedProperty, value)
-            btnClose.Visibility = If(value, Windows.Visibility.Hidden, Windows.Visibility.Visible)
+            RemoveBeaker.Visibility = If(value, Windows.Visibility.Hidden, Windows.Visibility.Visible)
         End Set
     End Property
 
@@ -414,7 +414,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                 ' The value is only computed when pHValue is empty or "-", so a reading already
                 ' set is kept.
                 If pHValue = vbNullString Or pHValue = "-" Then
-                    CalculatemV()
+                    pHValue = CalculatemV()
                 End If
             Else
                 If pHValue = vbNullString Or pHValue = "-" Then
@@ -611,7 +611,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
 
     End Sub
     Private Sub btnClose_MouseDown(sender As Object, e As RoutedEventArgs)
-        canvas1.Children.Remove(Me)
+        CType(Me.Parent, Panel).Children.Remove(Me)
     End Sub
 
     Private Sub colorComboboxSelectionChanged(sender As Object, e As SelectionChangedEventArgs)
