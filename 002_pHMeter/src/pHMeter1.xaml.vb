@@ -15,8 +15,8 @@ Partial Public Class pHMeter1
     ''' points in data units (mL, reading). MainCan holds the same curve in pixels.
     ''' </summary>
     Private isDragging1 As Boolean
-    Private wireDownAnimBoard As Storyboard
-    Private wireUpAnimBoard As Storyboard
+    Private wireDownAnimBoard As New Storyboard
+    Private wireUpAnimBoard As New Storyboard
     Private isDragging As Boolean
     Private mousePosition As Point
     Private currentPosition As Point
@@ -35,15 +35,15 @@ Partial Public Class pHMeter1
     ''' Index of the last drawn segment; −1 before the first.
     ''' </summary>
     Private LCounter As Short
-    Private noofLines As Short
-    Private lines As List(Of Line)
-    Private cLines As List(Of Line)
+    Private noofLines As Short = 900
+    Private lines As New List(Of Line)
+    Private cLines As New List(Of Line)
     ''' <summary>
     ''' TitrantVolume at the previous TitCalc call, so only the increment is added to the volumes.
     ''' </summary>
     Private temp As Double
-    Private tx1 As Label
-    Private tx2 As Label
+    Private tx1 As New Label
+    Private tx2 As New Label
     ''' <summary>
     ''' Last data point (mL, reading) appended to lines.
     ''' </summary>
@@ -92,7 +92,7 @@ Partial Public Class pHMeter1
     Private ka2 As Double
     Private ka3 As Double
 
-    Public Sub UserControl1_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+    Public Sub UserControl1_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' vb2 is sized to the control, so the Viewbox scales the whole meter with h or scale.
         vb2.Width = Me.Width
         vb2.Height = Me.Height
@@ -537,7 +537,7 @@ Partial Public Class pHMeter1
     End Sub
 
 
-    Private Sub UserControl1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub UserControl1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDoubleClick
 
         ' locked acts as a modal guard. While a help popup is open, dragging and the other help
         ' popups are blocked; each Close handler clears it.
@@ -560,7 +560,7 @@ Partial Public Class pHMeter1
 
     End Sub
 
-    Private Sub pHMeter_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub pHMeter_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDown
 
         If locked Then
         Else
@@ -575,7 +575,7 @@ Partial Public Class pHMeter1
 
     End Sub
 
-    Private Sub pHMeter_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs)
+    Private Sub pHMeter_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseMove
         If Not Me.Tag Is "Washing" Then
             If isDragging Then
                 Panel.SetZIndex(Me, 10)
@@ -606,7 +606,7 @@ Partial Public Class pHMeter1
 
 
     End Sub
-    Private Sub pHMeter_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub pHMeter_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseUp
 
         ReleaseMouseCapture()
         If isDragging Then
@@ -2425,8 +2425,23 @@ Partial Public Class pHMeter1
     End Sub
 
     Private Sub CalButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CalButton.Click
+        IsCalibrating = True
+        PrintText(" " + CStr(FindResource("pH26")) + " " + vbNewLine + " " + CStr(FindResource("pH27")))
+    End Sub
 
-
+    Private Sub EnterButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles EnterButton.Click
+        ' Calibration() leaves its verdict in Excep; the host lowers the electrode into the next buffer.
+        If electrodeDown Then UpClick()
+        Select Case Excep
+            Case "No error"
+                PrintText(" " + CStr(FindResource("pH28")) + " " + vbNewLine + " " + CStr(FindResource("pH29")))
+            Case "Finished"
+                IsCalibrating = False
+                PrintText(" " + CStr(FindResource("pH30")) + " " + vbNewLine + " " + CStr(FindResource("pH31")))
+            Case "Error in Calibration"
+                IsCalibrating = False
+                PrintText(" " + CStr(FindResource("pH32")))
+        End Select
     End Sub
 
 End Class
