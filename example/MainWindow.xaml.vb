@@ -78,26 +78,32 @@ Class MainWindow
             meter.titratorLocked = True
         Else
             titrator.locked = False
-            meter.titratorLocked = False
-            meter.IsTitrating = False
+            ' A meter standing free has no titration to end.
+            If meter.locked Then
+                meter.titratorLocked = False
+                meter.IsTitrating = False
+            End If
             If stirred IsNot Nothing Then stirred.stirSolution = False
         End If
     End Sub
 
     Private Sub TitrationStatusChanged(sender As Object, e As EventArgs)
         If titrator.TitrationStatus <> "Run" OrElse meter.IsTitrating Then Return
+        ' Only a meter locked in the beaker under the titrator's tubing takes the titration.
+        Dim b = BeakerAt(Canvas.GetLeft(titrator))
+        If Not meter.locked OrElse b Is Nothing OrElse BeakerAt(Canvas.GetLeft(meter) + 0.85 * meter.Width) IsNot b Then Return
         meter.TitrantType = titrator.TitrantType
         meter.TitrantMolarity = titrator.TitrantMolarity
         meter.IsTitrating = True
         ' The run starts from the titrator's count, so each later rise is measured from there.
         meter.TitrantVolume = titrator.TitrantVolume
-        stirred = BeakerAt(Canvas.GetLeft(titrator))
-        If stirred IsNot Nothing Then stirred.stirSolution = True
+        stirred = b
+        stirred.stirSolution = True
     End Sub
 
     Private Sub TitrantVolumeChanged(sender As Object, e As EventArgs)
         ' Setting the meter's TitrantVolume runs TitCalc: a reading, a log row and a segment of the curve.
-        If titrator.TitrationStatus = "Run" AndAlso titrator.TitrantVolume - meter.TitrantVolume >= 0.05 Then
+        If titrator.TitrationStatus = "Run" AndAlso meter.IsTitrating AndAlso titrator.TitrantVolume - meter.TitrantVolume >= 0.05 Then
             meter.TitrantVolume = titrator.TitrantVolume
         End If
     End Sub

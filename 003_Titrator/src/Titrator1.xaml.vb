@@ -135,7 +135,7 @@ Partial Public Class Titrator1
 
 
     'Various Titration Statuses (Fill, Pause, Run)
-    Public Shared TitrationStatusProperty As DependencyProperty = DependencyProperty.Register("TitrationStatus ", GetType(String), GetType(Titrator1))
+    Public Shared TitrationStatusProperty As DependencyProperty = DependencyProperty.Register("TitrationStatus", GetType(String), GetType(Titrator1))
     Public Property TitrationStatus As String
         Get
             Return GetValue(TitrationStatusProperty)
