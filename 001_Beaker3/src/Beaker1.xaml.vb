@@ -433,6 +433,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         If BeakerProp.IsOpen = True Then Exit Sub
         Me.isdragging = True
         MousePosition = e.GetPosition(sender)
+        If Not Double.IsNaN(Canvas.GetLeft(Me)) Then xx = Canvas.GetLeft(Me)
         yy = TableTop - Me.Height
         Me.CaptureMouse()
     End Sub
@@ -442,7 +443,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             Panel.SetZIndex(Me, 10)
             currentPosition = e.GetPosition(Me.canvas1)
             ' The position moves by the pointer's offset from the grab point. X is clamped to
-            ' 0..1900 but Y is not. xx carries over from the last drag.
+            ' 0..1900 but Y is not. xx starts from where the drag began.
             xx = xx + currentPosition.X - MousePosition.X
             yy = yy + currentPosition.Y - MousePosition.Y
             If xx > 1900 Then xx = 1900

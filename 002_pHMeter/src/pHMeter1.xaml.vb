@@ -567,8 +567,9 @@ Partial Public Class pHMeter1
             isDragging = True
             mousePosition = e.GetPosition(DirectCast(sender, pHMeter1))
 
-            ' Vertical drag starts from the control standing on TableTop. xx keeps the last
-            ' horizontal position.
+            ' Vertical drag starts from the control standing on TableTop, horizontal from where
+            ' it stands.
+            If Not Double.IsNaN(Canvas.GetLeft(Me)) Then xx = Canvas.GetLeft(Me)
             yy = TableTop - Me.Height
             CaptureMouse()
         End If
@@ -2442,6 +2443,10 @@ Partial Public Class pHMeter1
                 IsCalibrating = False
                 PrintText(" " + CStr(FindResource("pH32")))
         End Select
+    End Sub
+
+    Private Sub RemoveButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles RemoveButton.Click
+        CType(Me.Parent, Panel).Children.Remove(Me)
     End Sub
 
 End Class

@@ -455,6 +455,9 @@ Partial Public Class Titrator1
             isdragging = True
 
             MousePosition1 = e.GetPosition(DirectCast(sender, Titrator1))
+            ' The drag starts from where the control stands.
+            If Not Double.IsNaN(Canvas.GetLeft(Me)) Then xx = Canvas.GetLeft(Me)
+            If Not Double.IsNaN(Canvas.GetTop(Me)) Then yy = Canvas.GetTop(Me)
             ' Capturing the mouse keeps MouseMove and MouseUp arriving when the pointer leaves the
             ' control.
             Me.CaptureMouse()
@@ -514,6 +517,10 @@ Partial Public Class Titrator1
         ResumeButton.IsEnabled = True
 
         UpStoryboard.Pause()
+    End Sub
+
+    Private Sub RemoveButton_Click(sender As Object, e As RoutedEventArgs) Handles RemoveButton.Click
+        CType(Me.Parent, Panel).Children.Remove(Me)
     End Sub
 
     Private Sub UpStoryboard_Completed(sender As Object, e As EventArgs)
