@@ -1153,6 +1153,9 @@ Partial Public Class pHMeter1
                     kaNH3 = tempVol / 1.78E-05
             End Select
             temp = 0
+            ' A1 and B1 samples read no ka2 or ka3; a run before may have left them set.
+            ka2 = 0
+            ka3 = 0
             ' CDbl follows the thread culture. The culture is switched to en-US while AcidBase.xml
             ' is read, and the saved name is restored after the loop.
             Dim str As String = CultureInfo.CurrentCulture.Name
@@ -1674,7 +1677,7 @@ Partial Public Class pHMeter1
                 ' the titrant couple does (1.44 V for Ce). 0.0591 V is 2.303RT/F at 25 °C. Amounts
                 ' are mL × M, in mmol.
                 If CDbl(SolutionVolume) * CDbl(molarity1) > TitrantVolume * Convert.ToDouble(TitrantMolarity) Then
-                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / TitrantVolume * Convert.ToDouble(TitrantMolarity))
+                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
                 Else
                     ' Exactly at equivalence the difference is zero. Double division gives
                     ' Infinity instead of throwing, so the log is infinite.
@@ -1683,7 +1686,7 @@ Partial Public Class pHMeter1
                 PrintReactionCe("dd")
             Case "KMnO4"
                 If CDbl(SolutionVolume) * CDbl(molarity1) > TitrantVolume * Convert.ToDouble(TitrantMolarity) Then
-                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / TitrantVolume * Convert.ToDouble(TitrantMolarity))
+                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
                 Else
                     ' MnO₄⁻ takes five electrons: 0.0591/5 = 0.01182, with 1.51 V for its couple.
                     pH = 1.51 - 0.01182 * Math.Log10(CDbl(SolutionVolume) * CDbl(molarity1) / (TitrantVolume * Convert.ToDouble(TitrantMolarity) - CDbl(SolutionVolume) * CDbl(molarity1)))
@@ -2024,7 +2027,7 @@ Partial Public Class pHMeter1
             ' The buffer value is the four characters from index 6 of component1, compared with
             ' the four from index 9 of the display text. A value of "4.01" marks the buffer that
             ' ends calibration.
-            If component1.Length < 7 Then
+            If component1.Length < 10 Then
                 pH = "-"
                 PrintText(CStr(FindResource("pH33")))
                 Excep = "Error in Calibration"
