@@ -315,6 +315,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                     ttipCat.Add(valence)
             End Select
         End While
+        reader.Close()
         If Me.component1 = "Buffer7.00" Or Me.component1 = "Buffer4.01" Then
             RemoveBeaker.IsEnabled = False
         End If
@@ -341,6 +342,10 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         tTips.AddRange(ttipCat)
         canvas1.Children.Remove(btnClose)
         AddHandler btnClose.MouseDown, AddressOf btnClose_MouseDown
+        ' Selecting component1's row below runs compCombobox_SelectionChanged, which resets
+        ' ExcessVolume and recomputes pHValue; both are put back once the list is filled.
+        Dim reading As String = pHValue
+        Dim excess As String = ExcessVolume
         If compCombobox.Items.Count > 0 Then compCombobox.Items.Clear()
         Dim s As String = ""
         For i As Short = 0 To comps.Count - 1
@@ -381,6 +386,8 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             End If
 
         Next
+        pHValue = reading
+        ExcessVolume = excess
         Dim n As Integer = 0
         colorCombobox.Items.Clear()
         ' One row for each named colour in Colors. n counts rows so the saved colour can be
@@ -396,7 +403,8 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             n = n + 1
         Next
         ' The handler is attached after the list is filled, so on first load the initial selection
-        ' doesn't write a setting.
+        ' doesn't write a setting. A rerun detaches it first, so it is attached once.
+        RemoveHandler colorCombobox.SelectionChanged, AddressOf colorComboboxSelectionChanged
         AddHandler colorCombobox.SelectionChanged, AddressOf colorComboboxSelectionChanged
         Me.Sol.Visibility = Windows.Visibility.Visible
 
@@ -528,6 +536,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                 End Select
             End If
         End While
+        reader.Close()
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(tempName)
 
         For testpH As Double = conc To Ph Step i
@@ -576,9 +585,8 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                                         - (n * dissociationfraction1 + (n - 1) * dissociationfraction2 + dissociationfraction3) * molehydrogen + _
                         (Kw / newHydroniumconc - newHydroniumconc) * SolutionVolume
                     If a2 > 0 Then
-                        ' For B1 the result is mirrored to 14 - pH, using the coarse testpH rather
-                        ' than the refined j.
-                        If monofunctional = True Then Return (14 - testpH)
+                        ' For B1 the refined result is mirrored to 14 - pH.
+                        If monofunctional = True Then Return (14 - j)
                         Return j
                     End If
                 Next
@@ -629,12 +637,13 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
     End Sub
 
     ''' <summary>
-    ''' Needs a selected compound: with SelectedIndex -1 the compType lookup throws.
+    ''' With no compound selected (SelectedIndex -1) the defaults are saved and no reading is computed.
     ''' </summary>
     Private Sub OKButton_Click(sender As Object, e As RoutedEventArgs) Handles OKButton.Click
         BeakerProp.IsOpen = False
         SaveSetting("lab11", "Defaults", "solutionvolume", Me.SolutionVolume)
         SaveSetting("lab11", "Defaults", "molarity1", Me.Molarity1)
+        If compCombobox.SelectedIndex = -1 Then Exit Sub
         If Me.compType(compCombobox.SelectedIndex) = "redox" Then
             pHValue = CalculatemV()
         Else
@@ -709,15 +718,17 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                 Me.Molarity1 = CType(sender, TextBox).Text
                 Exit Sub
             End If
-            ' Only the first change is checked. A paste is removed as a whole unless all of it
-            ' passes IsNumeric.
-            If IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
+            ' Only the first change is checked. A deletion adds nothing and passes. A paste is
+            ' removed as a whole unless all of it passes IsNumeric.
+            If added = 0 Or IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
             Else
                 temp = True
                 object1.Text = object1.Text.Remove(startOffset, added)
             End If
         End If
-        Me.Molarity1 = CType(sender, TextBox).Text
+        ' An emptied molarity box is stored as "0", as the volume box is.
+        If molarityTextbox.Text = "" Then Molarity1 = "0" Else _
+               Me.Molarity1 = CType(sender, TextBox).Text
     End Sub
 
     Private Sub volumeTextbox_TextChanged(sender As Object, e As TextChangedEventArgs)
@@ -739,7 +750,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
                 Me.SolutionVolume = CType(sender, TextBox).Text
                 Exit Sub
             End If
-            If IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
+            If added = 0 Or IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
             Else
                 temp = True
                 object1.Text = object1.Text.Remove(startOffset, added)
@@ -753,11 +764,11 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
 
     ''' <summary>
     ''' Only the unstirred Sol path handles right-clicks. While stirring, right-clicks on stirredSol
-    ''' don't open the popup.
+    ''' don't open the popup. A buffer beaker opens its own popup, as on a double-click.
     ''' </summary>
     Private Sub Sol_MouseRightButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Sol.MouseRightButtonDown
         If Me.Locked = True Then Exit Sub
-        BeakerProp.IsOpen = True
+        UserControl1_MouseDoubleClick(sender, e)
     End Sub
 
     Private Sub OKButtonBuf_Click(sender As Object, e As RoutedEventArgs) Handles OKButtonBuf.Click
