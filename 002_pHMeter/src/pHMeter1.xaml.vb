@@ -180,7 +180,7 @@ Partial Public Class pHMeter1
 
     Private Sub DrawLargeCurve()
         ' The first child is kept; children added by earlier draws are removed.
-        LargeCurveCanvas.Children.RemoveRange(1, 1000)
+        LargeCurveCanvas.Children.RemoveRange(1, LargeCurveCanvas.Children.Count - 1)
         With LargeCurveCanvas
             .Width = 500
 
@@ -419,7 +419,7 @@ Partial Public Class pHMeter1
         ' Line is a reference type, so cLines(i) and lines(i) become the same object. The scaling
         ' below rewrites the stored data in place. For that reason cmb2_selectionChanged and
         ' btnClose_MouseDown convert back to mL and reading before the next draw or close.
-        For i As Short = 1 To LCounter
+        For i As Short = 0 To LCounter
             cLines(i) = lines(i)
         Next
 
@@ -492,7 +492,7 @@ Partial Public Class pHMeter1
             Case 5
                 Range = 40
         End Select
-        LargeCurveCanvas.Children.RemoveRange(1, 100)
+        LargeCurveCanvas.Children.RemoveRange(1, LargeCurveCanvas.Children.Count - 1)
 
         For i As Int16 = 0 To LCounter
             Dim l As Line = cLines(i)
@@ -1235,6 +1235,7 @@ Partial Public Class pHMeter1
 
                 End If
             End While
+            reader.Close()
 
             System.Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(str)
 
@@ -1645,7 +1646,7 @@ Partial Public Class pHMeter1
         ' from the previous pixel point.
         If LCounter = 0 Then
             l2.X1 = 10
-            l2.Y1 = bor1.ActualHeight - 15 - (PrevpH * (bor1.ActualHeight - 25) / 14)
+            l2.Y1 = bor1.ActualHeight - 17 - (PrevpH * (bor1.ActualHeight - 25) / 14)
             l2.X2 = x
             l2.Y2 = y
         Else
@@ -1726,10 +1727,10 @@ Partial Public Class pHMeter1
             l2.Y1 = y
             l2.X2 = x
             l2.Y2 = y
-            lines(LCounter + 1).X1 = TitrantVolume
-            lines(LCounter + 1).Y1 = e
-            lines(LCounter + 1).X2 = TitrantVolume
-            lines(LCounter + 1).Y2 = e
+            lines(LCounter).X1 = TitrantVolume
+            lines(LCounter).Y1 = e
+            lines(LCounter).X2 = TitrantVolume
+            lines(LCounter).Y2 = e
 
             pt.X = TitrantVolume
             pt.Y = e
@@ -1739,10 +1740,10 @@ Partial Public Class pHMeter1
             l2.Y1 = prevy
             l2.X2 = x
             l2.Y2 = y
-            lines(LCounter + 1).X1 = pt.X
-            lines(LCounter + 1).Y1 = pt.Y
-            lines(LCounter + 1).X2 = TitrantVolume
-            lines(LCounter + 1).Y2 = e
+            lines(LCounter).X1 = pt.X
+            lines(LCounter).Y1 = pt.Y
+            lines(LCounter).X2 = TitrantVolume
+            lines(LCounter).Y2 = e
             pt.X = TitrantVolume
             pt.Y = e
         End If
@@ -1795,6 +1796,7 @@ Partial Public Class pHMeter1
             If rtbText.Length < 14 Then
                 Exit Sub
             End If
+            displayInfo.Text = ""
             Dim d1 As String
             d1 = rtbText.Substring(2, 3)
             Dim rn As New Run()
@@ -2074,7 +2076,7 @@ Partial Public Class pHMeter1
         e.Handled = True
     End Sub
     '*********************************************************************************************************
-    Private Sub Reference_MouseLeave(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseEnter
+    Private Sub Reference_MouseLeave(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseLeave
         [ref].IsOpen = False
         e.Handled = True
     End Sub
@@ -2086,7 +2088,7 @@ Partial Public Class pHMeter1
         e.Handled = True
     End Sub
     '*********************************************************************************************************
-    Private Sub Junction_MouseLeave(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseEnter
+    Private Sub Junction_MouseLeave(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseLeave
         junction.IsOpen = False
         e.Handled = True
     End Sub
@@ -2098,7 +2100,7 @@ Partial Public Class pHMeter1
         e.Handled = True
     End Sub
     '*********************************************************************************************************
-    Private Sub Inner_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseEnter
+    Private Sub Inner_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseLeave
         InnerLayer.IsOpen = False
 
 
@@ -2112,7 +2114,7 @@ Partial Public Class pHMeter1
 
     End Sub
     '*********************************************************************************************************
-    Private Sub Outer_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseEnter
+    Private Sub Outer_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseLeave
         outerLayer.IsOpen = False
 
 
@@ -2125,7 +2127,7 @@ Partial Public Class pHMeter1
 
     End Sub
     '*********************************************************************************************************
-    Private Sub Dry_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseEnter
+    Private Sub Dry_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles pHelecHelp.MouseLeave
         dryLayer.IsOpen = False
 
         e.Handled = True
@@ -2304,13 +2306,13 @@ Partial Public Class pHMeter1
     '*********************************************************************************************************
     Dim t1 As Date
     ''' <summary>
-    ''' t1 holds the previous click and is shared with pHElec. Second is a whole number, so the test
-    ''' compares whole clock seconds: a second click within the same second opens the help. t1 is
-    ''' then cleared, so the next opening needs two clicks.
+    ''' t1 holds the previous click and is shared with pHElec. The test takes the time since that
+    ''' click: a second click within one second opens the help. t1 is then cleared, so the next
+    ''' opening needs two clicks.
     ''' </summary>
     Private Sub metalElec_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles metalElec.MouseLeftButtonDown
         If t1 <> Nothing Then
-            If Now.Second - t1.Second < 0.1 Then
+            If (Now - t1).TotalSeconds < 1 Then
                 locked = True
                 If metallicElecHelpCanvas.Visibility = System.Windows.Visibility.Visible Then
                     Exit Sub
@@ -2328,7 +2330,7 @@ Partial Public Class pHMeter1
 
     Private Sub pHElec_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles pHElec.MouseLeftButtonDown
         If t1 <> Nothing Then
-            If Now.Second - t1.Second < 0.2 Then
+            If (Now - t1).TotalSeconds < 1 Then
 
                 locked = True
                 Panel.SetZIndex(Me, 12)
