@@ -288,12 +288,16 @@ Partial Public Class Titrator1
                 transprogress.Duration = TimeSpan.FromSeconds(1200)
         End Select
 
+        ' A rerun replaces the animation and handlers of the run before, so each is there once.
+        UpStoryboard.Children.Clear()
         UpStoryboard.Children.Add(transprogress)
         Storyboard.SetTargetProperty(transprogress, New PropertyPath("Margin"))
         Storyboard.SetTarget(transprogress, PistonVBox)
 
         'Titration Up Storyboard
+        RemoveHandler UpStoryboard.Completed, AddressOf UpStoryboard_Completed
         AddHandler UpStoryboard.Completed, AddressOf UpStoryboard_Completed
+        RemoveHandler UpStoryboard.CurrentTimeInvalidated, AddressOf Upstoryboard_CurrentTimeInvalidated
         AddHandler UpStoryboard.CurrentTimeInvalidated, AddressOf Upstoryboard_CurrentTimeInvalidated
 
     End Sub
@@ -342,8 +346,9 @@ Partial Public Class Titrator1
 
                 Return
             End If
-            ' The inserted text is kept only if it is numeric or is the separator itself.
-            If (Not IsNumeric(tb.Text.Substring(start, added))) And Not (tb.Text.Substring(start, added) = dec) Then
+            ' The inserted text is kept only if it is numeric or is the separator itself. A deletion
+            ' inserts nothing and is kept.
+            If added > 0 And (Not IsNumeric(tb.Text.Substring(start, added))) And Not (tb.Text.Substring(start, added) = dec) Then
                 temp = True
                 tb.Text = tb.Text.Remove(start, added)
 
@@ -397,9 +402,9 @@ Partial Public Class Titrator1
         For i As Short = 0 To s.Length - 1
 
             Dim digit As String = s.Substring(i, 1)
-            ' Digits at index 4 or later are drawn as subscript. For example, "0.10 M NH3" keeps
-            ' 0.10 on the baseline and subscripts the 3.
-            If IsNumeric(digit) And i > 3 Then
+            ' Digits after the molarity are drawn as subscript. For example, "0.100 M NH3" keeps
+            ' 0.100 on the baseline and subscripts the 3.
+            If IsNumeric(digit) And i >= Len(TitrantMolarity) Then
                 Dim r As New Run
                 r.Text = digit
                 r.BaselineAlignment = BaselineAlignment.Subscript
@@ -586,7 +591,9 @@ Partial Public Class Titrator1
 
     Private Sub StartButton_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs) Handles StartButton.PreviewMouseDown
 
-        ' The status is already Run when the press begins, before Click fires.
+        ' The status is already Run when the press begins, before Click fires, unless Click refuses
+        ' the start past 35 mL.
+        If TitrantVolume > 35 Then Exit Sub
         TitrationStatus = "Run"
 
     End Sub
