@@ -20,7 +20,7 @@ Public Class Beaker1
     Dim xx, yy As Double
 
     Dim compType As New List(Of String)
-    Dim temp As Boolean
+    Dim ignoreTextChange As Boolean
     Dim btnClose As New TextBlock
     Dim indx As Short
     Dim comps As New List(Of String)
@@ -276,12 +276,12 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         comps.Clear()
         compType.Clear()
         tTips.Clear()
-        Dim A As New List(Of String)
-        Dim B As New List(Of String)
-        Dim CAT As New List(Of String)
-        Dim AS1 As New List(Of String)
-        Dim BS1 As New List(Of String)
-        Dim CATS As New List(Of String)
+        Dim acids As New List(Of String)
+        Dim bases As New List(Of String)
+        Dim cations As New List(Of String)
+        Dim acidTypes As New List(Of String)
+        Dim baseTypes As New List(Of String)
+        Dim cationTypes As New List(Of String)
         Dim ttipA As New List(Of String)
         Dim ttipB As New List(Of String)
         Dim ttipCat As New List(Of String)
@@ -291,7 +291,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         While reader.ReadToFollowing("Compound")
             reader.ReadToFollowing("AbbreviatedName")
 
-            Dim value1 As String = reader.ReadString()
+            Dim abbreviation As String = reader.ReadString()
             reader.ReadToFollowing("Name")
             Dim name As String = reader.ReadString()
             reader.ReadToFollowing("Charge")
@@ -302,16 +302,16 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             ' Any other charge leaves the compound out.
             Select Case charge
                 Case "-", "2-", "3-"
-                    A.Add(value1)
-                    AS1.Add(name)
+                    acids.Add(abbreviation)
+                    acidTypes.Add(name)
                     ttipA.Add(valence)
                 Case "+"
-                    B.Add(value1)
-                    BS1.Add(name)
+                    bases.Add(abbreviation)
+                    baseTypes.Add(name)
                     ttipB.Add(valence)
                 Case "cat"
-                    CAT.Add(value1)
-                    CATS.Add(name)
+                    cations.Add(abbreviation)
+                    cationTypes.Add(name)
                     ttipCat.Add(valence)
             End Select
         End While
@@ -325,20 +325,20 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         comps.Add("Acids")
         compType.Add("")
         tTips.Add("")
-        comps.AddRange(A)
-        compType.AddRange(AS1)
+        comps.AddRange(acids)
+        compType.AddRange(acidTypes)
         tTips.AddRange(ttipA)
         comps.Add("Bases")
         compType.Add("")
         tTips.Add("")
-        comps.AddRange(B)
-        compType.AddRange(BS1)
+        comps.AddRange(bases)
+        compType.AddRange(baseTypes)
         tTips.AddRange(ttipB)
         comps.Add("Cations")
         compType.Add("")
         tTips.Add("")
-        comps.AddRange(CAT)
-        compType.AddRange(CATS)
+        comps.AddRange(cations)
+        compType.AddRange(cationTypes)
         tTips.AddRange(ttipCat)
         canvas1.Children.Remove(btnClose)
         AddHandler btnClose.MouseDown, AddressOf btnClose_MouseDown
@@ -474,22 +474,21 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
     ''' </summary>
     Public Function CalculatepH(ByVal addedmmol As Double) As Double
         Dim Kw As Double = 1 * 10 ^ -14
-        Dim conc As Double = 0.0
-        Dim Ph As Double = 14.0
+        Dim startpH As Double = 0.0
+        Dim endpH As Double = 14.0
         Dim i As Double = 0.001
         Dim a1, a2, a3 As Double
         Dim a4 As Double
-        Dim newpka As Double = Math.Log10(Kw)
         ' Molarity1 and SolutionVolume are strings converted under the current culture here,
         ' before the switch to en-US below. addedmmol is added to this product, so it must use the
         ' same units, which is mmol when the volume is in mL.
         Dim molehydrogen As Double = Molarity1 * SolutionVolume
         Dim monofunctional As Boolean = False
         Dim n As Double = 3
-        Dim tempName As String
-        Dim constant1, constant2, constant3, constant4, hydrogenconc, hydroniumconc, newHydroniumconc, dissociationfraction1, dissociationfraction2, dissociationfraction3, dissociationfraction4 As Double
+        Dim cultureName As String
+        Dim constant1, constant2, constant3, constant4, denominator, hydroniumconc, newHydroniumconc, dissociationfraction1, dissociationfraction2, dissociationfraction3, dissociationfraction4 As Double
         Dim reader As XmlReader = New XmlTextReader("AcidBase.xml")
-        tempName = System.Globalization.CultureInfo.CurrentCulture.Name
+        cultureName = System.Globalization.CultureInfo.CurrentCulture.Name
 
         ' K values are parsed under en-US so exponent strings with a dot read the same whatever
         ' the user's culture. The original culture is restored after the loop.
@@ -537,22 +536,22 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             End If
         End While
         reader.Close()
-        System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(tempName)
+        System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.GetCultureInfo(cultureName)
 
-        For testpH As Double = conc To Ph Step i
+        For testpH As Double = startpH To endpH Step i
             newHydroniumconc = 10 ^ -testpH
             ' Shared denominator of the fractional composition: H^3 + K1·H^2 + K1·K2·H + K1·K2·K3.
             ' The four fractions below add up to 1. Example: A1 with K1 = 1e-5 at pH 5 gives a
             ' denominator of 2e-15, with fractions 0.5 and 0.5.
-            hydrogenconc = newHydroniumconc ^ n + _
+            denominator = newHydroniumconc ^ n + _
                             constant1 * newHydroniumconc ^ (n - 1) + _
                             constant1 * constant2 * newHydroniumconc ^ (n - 2) + _
                             constant1 * constant2 * constant3
 
-            dissociationfraction1 = newHydroniumconc ^ n / hydrogenconc
-            dissociationfraction2 = constant1 * newHydroniumconc ^ (n - 1) / hydrogenconc
-            dissociationfraction3 = constant1 * constant2 * newHydroniumconc ^ (n - 2) / hydrogenconc
-            dissociationfraction4 = constant1 * constant2 * constant3 / hydrogenconc
+            dissociationfraction1 = newHydroniumconc ^ n / denominator
+            dissociationfraction2 = constant1 * newHydroniumconc ^ (n - 1) / denominator
+            dissociationfraction3 = constant1 * constant2 * newHydroniumconc ^ (n - 2) / denominator
+            dissociationfraction4 = constant1 * constant2 * constant3 / denominator
 
             hydroniumconc = newHydroniumconc + constant4
             a1 = newHydroniumconc / hydroniumconc
@@ -567,16 +566,16 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
             If a2 > 0 Then
                 ' Restarting one coarse step back makes sure the crossing lies inside the finer
                 ' scan.
-                For j As Double = testpH - i To Ph Step i / 10
+                For j As Double = testpH - i To endpH Step i / 10
                     newHydroniumconc = 10 ^ -j
-                    hydrogenconc = newHydroniumconc ^ n + _
+                    denominator = newHydroniumconc ^ n + _
                                     constant1 * newHydroniumconc ^ (n - 1) + _
                                     constant1 * constant2 * newHydroniumconc ^ (n - 2) + _
                                     constant1 * constant2 * constant3
-                    dissociationfraction1 = newHydroniumconc ^ n / hydrogenconc
-                    dissociationfraction2 = constant1 * newHydroniumconc ^ (n - 1) / hydrogenconc
-                    dissociationfraction3 = constant1 * constant2 * newHydroniumconc ^ (n - 2) / hydrogenconc
-                    dissociationfraction4 = constant1 * constant2 * constant3 / hydrogenconc
+                    dissociationfraction1 = newHydroniumconc ^ n / denominator
+                    dissociationfraction2 = constant1 * newHydroniumconc ^ (n - 1) / denominator
+                    dissociationfraction3 = constant1 * constant2 * newHydroniumconc ^ (n - 2) / denominator
+                    dissociationfraction4 = constant1 * constant2 * constant3 / denominator
 
                     hydroniumconc = newHydroniumconc + constant4
                     a1 = newHydroniumconc / hydroniumconc
@@ -601,7 +600,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
         ' 0.01 the result is NaN.
         Return 0.68 - 0.0591 * Math.Log10(((SolutionVolume * Molarity1 - 0.01) / 0.01))
     End Function
-    Private Sub UserControl1_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseDoubleClick
+    Private Sub Beaker_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseDoubleClick
 
         ' Buffer beakers show a fixed-text popup instead of the properties popup. A locked beaker
         ' ignores double-clicks.
@@ -687,43 +686,40 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
 
 
     ''' <summary>
-    ''' Filters each edit to digits or the decimal separator. temp skips the TextChanged raised by
-    ''' this handler's own Text assignment. The flag is shared with the volume box.
+    ''' Filters each edit to digits or the decimal separator. ignoreTextChange skips the TextChanged
+    ''' raised by this handler's own Text assignment. The flag is shared with the volume box.
     ''' </summary>
     Private Sub molarityTextbox_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs)
         Dim separator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
 
-        Dim index As Integer
-        Dim object1 As TextBox = TryCast(sender, System.Windows.Controls.TextBox)
-        index = object1.CaretIndex
+        Dim box As TextBox = TryCast(sender, System.Windows.Controls.TextBox)
 
         Dim added As Integer
         Dim startOffset As Integer
 
-        If temp = True Then
-            temp = False
+        If ignoreTextChange = True Then
+            ignoreTextChange = False
             e.Handled = True
         Else
             Dim change As TextChange = e.Changes.ElementAt(0)
             added = change.AddedLength
             startOffset = change.Offset
 
-            Dim tempString = object1.Text
-            Dim longer = tempString.Split(separator)
+            Dim parts = box.Text.Split(separator)
             ' More than one separator, for example typing "." into "0.1", splits into three parts,
             ' and the inserted text is removed.
-            If longer.Count > 2 Then
-                temp = True
-                object1.Text = object1.Text.Remove(startOffset, added)
+            If parts.Count > 2 Then
+                ignoreTextChange = True
+                box.Text = box.Text.Remove(startOffset, added)
                 Me.Molarity1 = CType(sender, TextBox).Text
                 Exit Sub
             End If
             ' Only the first change is checked. A deletion adds nothing and passes. A paste is
             ' removed as a whole unless all of it passes IsNumeric.
-            If added = 0 Or IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
+            If added = 0 Or IsNumeric(box.Text.Substring(startOffset, added)) Or box.Text.Substring(startOffset, added) = separator Then
             Else
-                temp = True
-                object1.Text = object1.Text.Remove(startOffset, added)
+                ignoreTextChange = True
+                box.Text = box.Text.Remove(startOffset, added)
             End If
         End If
         ' An emptied molarity box is stored as "0", as the volume box is.
@@ -733,27 +729,26 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
 
     Private Sub volumeTextbox_TextChanged(sender As Object, e As TextChangedEventArgs)
         Dim separator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
-        Dim object1 As TextBox = TryCast(sender, System.Windows.Controls.TextBox)
-        If temp = True Then
-            temp = False
+        Dim box As TextBox = TryCast(sender, System.Windows.Controls.TextBox)
+        If ignoreTextChange = True Then
+            ignoreTextChange = False
             e.Handled = True
         Else
             Dim change As TextChange = e.Changes.ElementAt(0)
             Dim added = change.AddedLength
             Dim startOffset As Integer = change.Offset
 
-            Dim tempString = object1.Text
-            Dim longer = tempString.Split(separator)
-            If longer.Count > 2 Then
-                temp = True
-                object1.Text = object1.Text.Remove(startOffset, added)
+            Dim parts = box.Text.Split(separator)
+            If parts.Count > 2 Then
+                ignoreTextChange = True
+                box.Text = box.Text.Remove(startOffset, added)
                 Me.SolutionVolume = CType(sender, TextBox).Text
                 Exit Sub
             End If
-            If added = 0 Or IsNumeric(object1.Text.Substring(startOffset, added)) Or object1.Text.Substring(startOffset, added) = separator Then
+            If added = 0 Or IsNumeric(box.Text.Substring(startOffset, added)) Or box.Text.Substring(startOffset, added) = separator Then
             Else
-                temp = True
-                object1.Text = object1.Text.Remove(startOffset, added)
+                ignoreTextChange = True
+                box.Text = box.Text.Remove(startOffset, added)
             End If
         End If
         ' An emptied volume box is stored as "0", so the multiplication in CalculatepH still gets
@@ -768,7 +763,7 @@ DependencyProperty.Register("FullName", GetType(String), GetType(Beaker1))
     ''' </summary>
     Private Sub Sol_MouseRightButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Sol.MouseRightButtonDown
         If Me.Locked = True Then Exit Sub
-        UserControl1_MouseDoubleClick(sender, e)
+        Beaker_MouseDoubleClick(sender, e)
     End Sub
 
     Private Sub OKButtonBuf_Click(sender As Object, e As RoutedEventArgs) Handles OKButtonBuf.Click
