@@ -83,7 +83,7 @@ Partial Public Class Titrator1
     ''' <summary>
     ''' This holds the last dispensed volume, which is the starting point of the drain countdown.
     ''' </summary>
-    Private bvolume As Double
+    Private dispensedVolume As Double
 
     Public Property TitrantVolume As Double
         Get
@@ -195,7 +195,7 @@ Partial Public Class Titrator1
 
     'Filling processor
     Private filled As Short = 0
-    Private temp As Boolean
+    Private ignoreTextChange As Boolean
 
     Private Titrants As New List(Of String) From {"HCl", "KOH", "NH3", "Ce(IV)", "KMnO4"}
     Private UpStoryboard As New Storyboard
@@ -230,10 +230,9 @@ Partial Public Class Titrator1
         Dim speed As Double
         ' A missing or unparsable saved value leaves the slider at its XAML value of 1.
         If Double.TryParse(savedSpeed, speed) Then Slider1.Value = speed
-        Dim index = TitrantCombobox.SelectedIndex
         TitrantCombobox.Items.Clear()
 
-        Dim temp As String = ""
+        Dim titrant As String = ""
         For i As Short = 0 To Titrants.Count - 1
             Dim tb As New TextBlock
             TitrantCombobox.Items.Add(tb)
@@ -244,21 +243,21 @@ Partial Public Class Titrator1
                 TitrantCombobox.SelectedIndex = i
             End If
 
-            temp = Titrants(i)
-            For j As Short = 0 To temp.Length - 1
-                Dim digit As String = temp.Substring(j, 1)
+            titrant = Titrants(i)
+            For j As Short = 0 To titrant.Length - 1
+                Dim character As String = titrant.Substring(j, 1)
                 ' Digits inside a formula are drawn as subscript, such as the 4 in KMnO4. Other
                 ' characters stay on the baseline.
-                If IsNumeric(digit) Then
+                If IsNumeric(character) Then
 
                     Dim ra As New Run
-                    ra.Text = digit
+                    ra.Text = character
                     ra.BaselineAlignment = BaselineAlignment.Subscript
                     ra.FontSize = 8
                     tb.Inlines.Add(ra)
                 Else
                     Dim ra As New Run
-                    ra.Text = digit
+                    ra.Text = character
                     ra.FontSize = 12
                     ra.BaselineAlignment = BaselineAlignment.Baseline
                     tb.Inlines.Add(ra)
@@ -309,9 +308,9 @@ Partial Public Class Titrator1
             ' example, a 10 mL buret after two drains at progress 0.25 shows 10 * (2 + 0.25) =
             ' 22.5 mL.
             TitrantVolume = Me.buretVolume * (filled + clock.CurrentProgress)
-            bvolume = TitrantVolume
+            dispensedVolume = TitrantVolume
 
-            mL.Text = bvolume.ToString("00.000")
+            mL.Text = dispensedVolume.ToString("00.000")
             StartButton.IsEnabled = False
             ' Dispensing halts with status Pause once the total passes 40 mL.
             If TitrantVolume > 40 Then
@@ -327,8 +326,8 @@ Partial Public Class Titrator1
         Dim tb As TextBox = TryCast(sender, TextBox)
         ' Setting tb.Text below raises TextChanged again. This flag makes that nested call pass
         ' through without re-checking.
-        If temp Then
-            temp = False
+        If ignoreTextChange Then
+            ignoreTextChange = False
             e.Handled = True
         Else
             ' Only the first change of the edit is checked.
@@ -340,7 +339,7 @@ Partial Public Class Titrator1
             ' taken out.
             Dim s = tb.Text.Split(New Char() {dec})
             If s.Count > 2 Then
-                temp = True
+                ignoreTextChange = True
                 tb.Text = tb.Text.Remove(start, added)
                 TitrantMolarity = DirectCast(sender, TextBox).Text
 
@@ -349,7 +348,7 @@ Partial Public Class Titrator1
             ' The inserted text is kept only if it is numeric or is the separator itself. A deletion
             ' inserts nothing and is kept.
             If added > 0 And (Not IsNumeric(tb.Text.Substring(start, added))) And Not (tb.Text.Substring(start, added) = dec) Then
-                temp = True
+                ignoreTextChange = True
                 tb.Text = tb.Text.Remove(start, added)
 
 
@@ -360,7 +359,6 @@ Partial Public Class Titrator1
 
 
     Private Sub titrant_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
-        Dim s As TextBlock = DirectCast(sender, ComboBox).SelectedItem
         TitrantType = Titrants(DirectCast(sender, ComboBox).SelectedIndex)
         ChangeType()
     End Sub
@@ -395,25 +393,24 @@ Partial Public Class Titrator1
                 TitrantCombobox.SelectedIndex = 4
 
         End Select
-        Dim s As String = ""
-        s = TitrantMolarity & " M " & TitrantType
+        Dim s As String = TitrantMolarity & " M " & TitrantType
         ' The text is cleared first, because the runs are appended to it.
         titType.Text = ""
         For i As Short = 0 To s.Length - 1
 
-            Dim digit As String = s.Substring(i, 1)
+            Dim character As String = s.Substring(i, 1)
             ' Digits after the molarity are drawn as subscript. For example, "0.100 M NH3" keeps
             ' 0.100 on the baseline and subscripts the 3.
-            If IsNumeric(digit) And i >= Len(TitrantMolarity) Then
+            If IsNumeric(character) And i >= Len(TitrantMolarity) Then
                 Dim r As New Run
-                r.Text = digit
+                r.Text = character
                 r.BaselineAlignment = BaselineAlignment.Subscript
                 r.FontSize = 6
                 titType.Inlines.Add(r)
 
             Else
                 Dim r As New Run
-                r.Text = digit
+                r.Text = character
                 r.FontSize = 10
 
                 r.BaselineAlignment = BaselineAlignment.Baseline
@@ -430,7 +427,7 @@ Partial Public Class Titrator1
         If clock.CurrentProgress IsNot Nothing Then
             ' The display counts down in a straight line from the last dispensed volume to zero
             ' over the drain.
-            TitrantVolume = bvolume - clock.CurrentProgress * bvolume
+            TitrantVolume = dispensedVolume - clock.CurrentProgress * dispensedVolume
             mL.Text = TitrantVolume.ToString("00.000")
         End If
     End Sub
@@ -538,14 +535,14 @@ Partial Public Class Titrator1
     Private Sub DownStoryboard_Completed(sender As Object, e As EventArgs)
         valve.Fill = Brushes.Bisque
 
-        bvolume = bvolume - filled * buretVolume
+        dispensedVolume = dispensedVolume - filled * buretVolume
         DownButton.IsEnabled = False
         PauseButton.IsEnabled = False
         ResumeButton.IsEnabled = False
         ' Start becomes available again only while the control is locked.
         If locked Then StartButton.IsEnabled = True
-        ' The next dispense sets bvolume again from its first tick.
-        bvolume = 0
+        ' The next dispense sets dispensedVolume again from its first tick.
+        dispensedVolume = 0
         TitrationStatus = "Fill"
 
 
@@ -602,13 +599,12 @@ Partial Public Class Titrator1
 
         helpCanvas.IsOpen = False
 
-        DirectCast(e, MouseButtonEventArgs).Handled = True
+        e.Handled = True
 
     End Sub
 
     Private Sub TitrantCombobox_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles TitrantCombobox.SelectionChanged
 
-        Dim s As TextBlock = DirectCast(sender, ComboBox).SelectedItem
         ' The index is -1 while the items are cleared and rebuilt in the Loaded handler.
         If TitrantCombobox.SelectedIndex = -1 Then Exit Sub
         TitrantType = Titrants(TitrantCombobox.SelectedIndex)
