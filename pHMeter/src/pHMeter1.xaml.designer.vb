@@ -102,7 +102,7 @@ Partial Public Class pHMeter1
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
     Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
         If (connectionId = 1) Then
-            AddHandler CType(target, System.Windows.Media.Animation.Storyboard).Completed, New System.EventHandler(AddressOf Me.HandelUp_completed)
+            AddHandler CType(target, System.Windows.Media.Animation.Storyboard).Completed, New System.EventHandler(AddressOf Me.HandleUp_Completed)
             Return
         End If
         If (connectionId = 2) Then
@@ -367,7 +367,7 @@ Partial Public Class pHMeter1
         End If
         If (connectionId = 64) Then
             Me.HandleDown = CType(target, System.Windows.Media.Animation.Storyboard)
-            AddHandler Me.HandleDown.Completed, New System.EventHandler(AddressOf Me.HandelDown_Completed)
+            AddHandler Me.HandleDown.Completed, New System.EventHandler(AddressOf Me.HandleDown_Completed)
             Return
         End If
         If (connectionId = 65) Then

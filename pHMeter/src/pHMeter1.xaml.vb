@@ -10,11 +10,9 @@ Imports System.Xml
 
 Partial Public Class pHMeter1
 
-    ''' <summary>
-    ''' Field notes: PrevpH = 0 means no titration run is in progress. The lines list holds curve
-    ''' points in data units (mL, reading). MainCan holds the same curve in pixels.
-    ''' </summary>
-    Private isDragging1 As Boolean
+    ' PrevpH = 0 means no titration run is in progress. The lines list holds curve points in data
+    ' units (mL, reading). MainCan holds the same curve in pixels.
+    Private isPanning As Boolean
     Private wireDownAnimBoard As New Storyboard
     Private wireUpAnimBoard As New Storyboard
     Private isDragging As Boolean
@@ -41,7 +39,7 @@ Partial Public Class pHMeter1
     ''' <summary>
     ''' TitrantVolume at the previous TitCalc call, so only the increment is added to the volumes.
     ''' </summary>
-    Private temp As Double
+    Private lastTitrantVolume As Double
     Private tx1 As New Label
     Private tx2 As New Label
     ''' <summary>
@@ -52,10 +50,10 @@ Partial Public Class pHMeter1
     ''' Sample amount in mmol, fixed for a run.
     ''' </summary>
     Private mmol As Double
-    Private topH As Double
     ''' <summary>
     ''' pH the scan runs toward: 14 or 0.
     ''' </summary>
+    Private topH As Double
     Private offset As Double
     ''' <summary>
     ''' +1 when the titrant raises pH (KOH, NH3), −1 for HCl. It sets the scan direction and the
@@ -76,8 +74,8 @@ Partial Public Class pHMeter1
     ''' <summary>
     ''' Acid constant of the titrant's conjugate; it sets the fraction ba that reacts.
     ''' </summary>
-    Private kaNH3 As Double
-    Private xxx As Double
+    Private titrantKa As Double
+    Private panLeft As Double
     ''' <summary>
     ''' Display font size, taken from displayInfo by PrintText.
     ''' </summary>
@@ -144,21 +142,21 @@ Partial Public Class pHMeter1
     End Sub
     '*********************************************************************************************************
     Private Sub can4_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles can4.MouseDown
-        isDragging1 = True
+        isPanning = True
         mousePosition = e.GetPosition(MainCan)
         can4.CaptureMouse()
         e.Handled = True
     End Sub
     '*********************************************************************************************************
     Private Sub can4_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles can4.MouseMove
-        If isDragging1 Then
+        If isPanning Then
             currentPosition = e.GetPosition(MainCan)
-            ' xxx is the pan offset of MainCan, kept between −700 and 0, so the graph only slides
-            ' left of its start.
-            xxx = xxx + currentPosition.X - mousePosition.X
-            If xxx > 0 Then xxx = 0
-            If xxx < -700 Then xxx = -700
-            Canvas.SetLeft(MainCan, xxx)
+            ' panLeft is the pan offset of MainCan, kept between −700 and 0, so the graph only
+            ' slides left of its start.
+            panLeft = panLeft + currentPosition.X - mousePosition.X
+            If panLeft > 0 Then panLeft = 0
+            If panLeft < -700 Then panLeft = -700
+            Canvas.SetLeft(MainCan, panLeft)
             e.Handled = True
         End If
     End Sub
@@ -173,7 +171,7 @@ Partial Public Class pHMeter1
     '*********************************************************************************************************
     Private Sub can4_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles can4.MouseUp
         can4.ReleaseMouseCapture()
-        isDragging1 = False
+        isPanning = False
         e.Handled = True
     End Sub
 
@@ -255,10 +253,9 @@ Partial Public Class pHMeter1
         list.Add("20 mL")
         list.Add("40 mL")
 
-        Dim ls As IList(Of String) = list
         Dim cmb As New ComboBox
         With cmb
-            .ItemsSource = ls
+            .ItemsSource = list
             .Width = 70
             .Height = 16
             .Padding = New Thickness(5, 0, 0, 2)
@@ -297,18 +294,18 @@ Partial Public Class pHMeter1
 
         '**********************************************************************************************
 
-        Dim my As New GeometryGroup
+        Dim axes As New GeometryGroup
         Dim l As New LineGeometry
         ' Plot origin is (70, Height − 50); the x axis runs to Width − 20.
         l.StartPoint = New Point(70, LargeCurveCanvas.Height - 50)
         l.EndPoint = New Point(LargeCurveCanvas.Width - 20, LargeCurveCanvas.Height - 50)
 
-        my.Children.Add(l)
+        axes.Children.Add(l)
 
         Dim l1 As New LineGeometry
         l1.StartPoint = New Point(71, 70)
         l1.EndPoint = New Point(71, LargeCurveCanvas.Height - 50)
-        my.Children.Add(l1)
+        axes.Children.Add(l1)
 
         For i As Short = 1 To 4
             Dim l2 As New LineGeometry
@@ -324,7 +321,7 @@ Partial Public Class pHMeter1
             Canvas.SetTop(label, LargeCurveCanvas.Height - 55)
             LargeCurveCanvas.Children.Add(label)
 
-            my.Children.Add(l2)
+            axes.Children.Add(l2)
         Next
 
         Dim lbl As New Label
@@ -348,7 +345,7 @@ Partial Public Class pHMeter1
                     ' 16.4 px per pH, and pH 12 sits at y ≈ 102.9.
                     l3.StartPoint = New Point(71, (LargeCurveCanvas.Height - 120) * i / 7 + 70)
                     l3.EndPoint = New Point(75, (LargeCurveCanvas.Height - 120) * i / 7 + 70)
-                    my.Children.Add(l3)
+                    axes.Children.Add(l3)
                 Next
                 For i As Short = 6 To 1 Step -1
                     Dim label As New Label
@@ -377,7 +374,7 @@ Partial Public Class pHMeter1
                     ' 120)/2 px per volt, so the plot spans 0–2 V; Height 350 gives 115 px per V.
                     l3.StartPoint = New Point(71, (LargeCurveCanvas.Height - 120) * i / 10 + 70)
                     l3.EndPoint = New Point(81, (LargeCurveCanvas.Height - 120) * i / 10 + 70)
-                    my.Children.Add(l3)
+                    axes.Children.Add(l3)
                 Next
 
                 For i As Int16 = 9 To 1 Step -1
@@ -401,7 +398,7 @@ Partial Public Class pHMeter1
         End Select
 
 
-        path.Data = my
+        path.Data = axes
         LargeCurveCanvas.Children.Add(path)
         '**********************************************************************************************************
 
@@ -474,11 +471,11 @@ Partial Public Class pHMeter1
     End Sub
 
     Public Sub cmb2_selectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
-        Dim ttt As ComboBox = DirectCast(sender, ComboBox)
-        ' rad keeps the old Range. The lines are in pixels for that scale and must be converted
+        Dim combo As ComboBox = DirectCast(sender, ComboBox)
+        ' oldRange keeps the old Range. The lines are in pixels for that scale and must be converted
         ' back with it before the redraw.
-        Dim rad As Double = Range
-        Select Case ttt.SelectedIndex
+        Dim oldRange As Double = Range
+        Select Case combo.SelectedIndex
             Case 0
                 Range = 1
             Case 1
@@ -498,9 +495,9 @@ Partial Public Class pHMeter1
             Dim l As Line = cLines(i)
             ' Inverse of DrawLargeCurve's mapping. Example: Range 20, scaleX 20.5, x 275 gives
             ' (275 − 70)·20/20/20.5 = 10 mL.
-            l.X1 = (l.X1 - 70) * rad / 20 / scaleX
+            l.X1 = (l.X1 - 70) * oldRange / 20 / scaleX
             l.Y1 = (LargeCurveCanvas.Height - l.Y1 - 50) / scaleY
-            l.X2 = (l.X2 - 70) * rad / 20 / scaleX
+            l.X2 = (l.X2 - 70) * oldRange / 20 / scaleX
             l.Y2 = (LargeCurveCanvas.Height - l.Y2 - 50) / scaleY
         Next
 
@@ -537,7 +534,7 @@ Partial Public Class pHMeter1
     End Sub
 
 
-    Private Sub UserControl1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDoubleClick
+    Private Sub pHMeter_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDoubleClick
 
         ' locked acts as a modal guard. While a help popup is open, dragging and the other help
         ' popups are blocked; each Close handler clears it.
@@ -939,11 +936,10 @@ Partial Public Class pHMeter1
                 bor1.Visibility = System.Windows.Visibility.Hidden
 
 
-                Dim l As Integer = MainCan.Children.Count
                 ' Segments sit at the front (DrawCurve inserts at 0). Removing Count − 1 from
                 ' index 0 drops them and keeps the last child, so MainCan must hold at least one
                 ' child.
-                MainCan.Children.RemoveRange(0, l - 1)
+                MainCan.Children.RemoveRange(0, MainCan.Children.Count - 1)
 
             End If
         End Set
@@ -1103,9 +1099,8 @@ Partial Public Class pHMeter1
     End Sub
 
     Private Sub TitCalc()
-        ' tempVol is Kw, 1e-14; kw is its negative log, 14.
-        Dim tempVol As Double = 1.0E-14
-        Dim kw As Double = -Math.Log10(tempVol)
+        Dim Kw As Double = 1.0E-14
+        Dim pKw As Double = -Math.Log10(Kw)
         Dim pH As Double
         Dim volume As Double
 
@@ -1133,26 +1128,26 @@ Partial Public Class pHMeter1
             ' recomputed from it on every call.
             mmol = Convert.ToDouble(molarity1) * CDbl(SolutionVolume)
 
-            ' Only these three titrants set topH, stp and kaNH3. kaNH3 is 1e-14/1.3e5 ≈ 7.7e-20
-            ' for HCl, 1e-14/1e4 = 1e-18 for KOH, and 1e-14/1.78e-5 ≈ 5.6e-10 for NH3.
+            ' Only these three titrants set topH, stp and titrantKa. titrantKa is 1e-14/1.3e5 ≈
+            ' 7.7e-20 for HCl, 1e-14/1e4 = 1e-18 for KOH, and 1e-14/1.78e-5 ≈ 5.6e-10 for NH3.
             Select Case TitrantType
 
                 Case "HCl"
                     topH = 0
                     stp = -1
-                    kaNH3 = tempVol / (13 * 10 ^ 4)
+                    titrantKa = Kw / (13 * 10 ^ 4)
 
                 Case "KOH"
                     topH = 14
                     stp = 1
-                    kaNH3 = tempVol / 10 ^ 4
+                    titrantKa = Kw / 10 ^ 4
 
                 Case "NH3"
                     topH = 14
                     stp = 1
-                    kaNH3 = tempVol / 1.78E-05
+                    titrantKa = Kw / 1.78E-05
             End Select
-            temp = 0
+            lastTitrantVolume = 0
             ' A1 and B1 samples read no ka2 or ka3; a run before may have left them set.
             ka2 = 0
             ka3 = 0
@@ -1187,7 +1182,7 @@ Partial Public Class pHMeter1
                                 reader.ReadToFollowing("K1")
                                 ' For HCl the constant is stored as 1e-14/K to fit the mirrored
                                 ' [OH⁻] formula. For B1 the two forms are swapped the other way.
-                                ka1 = tempVol / CDbl(reader.ReadString())
+                                ka1 = Kw / CDbl(reader.ReadString())
                             End If
 
                         Case "A2"
@@ -1200,9 +1195,9 @@ Partial Public Class pHMeter1
                                 reader.ReadToFollowing("K1")
                                 ' Reversed order for HCl: Kb1 = 1e-14/Ka2 goes to ka1, and Kb2 =
                                 ' 1e-14/Ka1 goes to ka2.
-                                ka2 = tempVol / CDbl(reader.ReadString())
+                                ka2 = Kw / CDbl(reader.ReadString())
                                 reader.ReadToFollowing("K2")
-                                ka1 = tempVol / CDbl(reader.ReadString())
+                                ka1 = Kw / CDbl(reader.ReadString())
                             End If
                         Case "A3"
                             If stp = 1 Then
@@ -1216,16 +1211,16 @@ Partial Public Class pHMeter1
                                 reader.ReadToFollowing("K1")
                                 ' Same reversal for three constants: K3 feeds ka1 and K1 feeds
                                 ' ka3.
-                                ka3 = tempVol / CDbl(reader.ReadString())
+                                ka3 = Kw / CDbl(reader.ReadString())
                                 reader.ReadToFollowing("K2")
-                                ka2 = tempVol / CDbl(reader.ReadString())
+                                ka2 = Kw / CDbl(reader.ReadString())
                                 reader.ReadToFollowing("K3")
-                                ka1 = tempVol / CDbl(reader.ReadString())
+                                ka1 = Kw / CDbl(reader.ReadString())
                             End If
                         Case "B1"
                             If stp = 1 Then
                                 reader.ReadToFollowing("K1")
-                                ka1 = tempVol / CDbl(reader.ReadString())
+                                ka1 = Kw / CDbl(reader.ReadString())
                             Else
                                 reader.ReadToFollowing("K1")
                                 ka1 = CDbl(reader.ReadString())
@@ -1241,15 +1236,15 @@ Partial Public Class pHMeter1
 
         End If
         '*********************************************************************************************
-        ExcessVolume = CStr(CDbl(ExcessVolume) + (stp * (TitrantVolume - temp)))
+        ExcessVolume = CStr(CDbl(ExcessVolume) + (stp * (TitrantVolume - lastTitrantVolume)))
         ' ExcessVolume has just moved by the signed increment: up for KOH and NH3, down for HCl.
         ' SolutionVolume moves by the plain increment. Example: TitrantVolume going from 2.0 to
         ' 2.5 adds 0.5 mL.
-        SolutionVolume = CStr(CDbl(SolutionVolume) + (TitrantVolume - temp))
-        ' temp keeps this TitrantVolume so the next call adds only the difference. molarity1 below
-        ' is the diluted sample: 2 mmol in 20 mL reads 0.1 M, and after 5 mL of titrant reads 2/25
-        ' = 0.08 M.
-        temp = TitrantVolume
+        SolutionVolume = CStr(CDbl(SolutionVolume) + (TitrantVolume - lastTitrantVolume))
+        ' lastTitrantVolume keeps this TitrantVolume so the next call adds only the difference.
+        ' molarity1 below is the diluted sample: 2 mmol in 20 mL reads 0.1 M, and after 5 mL of
+        ' titrant reads 2/25 = 0.08 M.
+        lastTitrantVolume = TitrantVolume
         '*********************************************************************************************   
         molarity1 = CStr(mmol / CDbl(SolutionVolume))
         '*********************************************************************************************
@@ -1267,7 +1262,7 @@ Partial Public Class pHMeter1
             If stp = 1 Then
                 H2 = 10 ^ -pH
             Else
-                H2 = 10 ^ (-kw + pH)
+                H2 = 10 ^ (-pKw + pH)
             End If
             ' den0 is the sum of the four protonation forms. Each alpha is one term over it. With
             ' ka2 = ka3 = 0 only the first two terms remain, and 3 − 3·alpha2 − 2·alpha1 reduces
@@ -1277,9 +1272,9 @@ Partial Public Class pHMeter1
             alpha2 = H2 ^ 3 / den0
             alpha1 = ka1 * H2 ^ 2 / den0
             alpha0 = ka1 * ka2 * H2 / den0
-            ' ba is the share of titrant that reacts at this pH. For KOH, kaNH3 = 1e-18, so ba ≈ 1
-            ' everywhere. For NH3, kaNH3 ≈ 5.6e-10, so ba = 0.5 at pH 9.25.
-            den1 = H2 + kaNH3
+            ' ba is the share of titrant that reacts at this pH. For KOH, titrantKa = 1e-18, so ba ≈
+            ' 1 everywhere. For NH3, titrantKa ≈ 5.6e-10, so ba = 0.5 at pH 9.25.
+            den1 = H2 + titrantKa
             Dim ba As Double = H2 / den1
             ' Proton balance solved for titrant volume. 3·mmol minus the protons still bound gives
             ' the mmol released: 3 for alpha2, 2 for alpha1, 1 for alpha0, none for the
@@ -1287,7 +1282,7 @@ Partial Public Class pHMeter1
             ' mL). Dividing by TitrantMolarity·ba turns mmol into mL. Example with ka2 = ka3 = 0,
             ' KOH (ba ≈ 1) and pH 12: 2 mmol fully released plus 0.01 M·25 mL = 2.25 mmol, which
             ' at 0.1 M is 22.5 mL.
-            volume = (3 * mmol - (3 * alpha2 + 2 * alpha1 + alpha0) * mmol + (tempVol / H2 - H2) * CDbl(SolutionVolume)) / (Convert.ToDouble(TitrantMolarity) * ba)
+            volume = (3 * mmol - (3 * alpha2 + 2 * alpha1 + alpha0) * mmol + (Kw / H2 - H2) * CDbl(SolutionVolume)) / (Convert.ToDouble(TitrantMolarity) * ba)
             ' startVol is the modelled volume at the first scanned pH. Plotted and compared
             ' volumes therefore start at zero at the measured start pH.
             If startVol = 0 Then
@@ -1671,38 +1666,38 @@ Partial Public Class pHMeter1
         If TitrantVolume = 0 Then
             Exit Sub
         End If
-        Dim pH As Double
+        Dim potential As Double
         Select Case TitrantType
             Case "Ce(IV)"
                 ' Before equivalence the Fe³⁺/Fe²⁺ couple sets the potential (0.68 V); after it,
                 ' the titrant couple does (1.44 V for Ce). 0.0591 V is 2.303RT/F at 25 °C. Amounts
                 ' are mL × M, in mmol.
                 If CDbl(SolutionVolume) * CDbl(molarity1) > TitrantVolume * Convert.ToDouble(TitrantMolarity) Then
-                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
+                    potential = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
                 Else
                     ' Exactly at equivalence the difference is zero. Double division gives
                     ' Infinity instead of throwing, so the log is infinite.
-                    pH = 1.44 - 0.0591 * Math.Log10(CDbl(SolutionVolume) * CDbl(molarity1) / (TitrantVolume * Convert.ToDouble(TitrantMolarity) - CDbl(SolutionVolume) * CDbl(molarity1)))
+                    potential = 1.44 - 0.0591 * Math.Log10(CDbl(SolutionVolume) * CDbl(molarity1) / (TitrantVolume * Convert.ToDouble(TitrantMolarity) - CDbl(SolutionVolume) * CDbl(molarity1)))
                 End If
                 PrintReactionCe("dd")
             Case "KMnO4"
                 If CDbl(SolutionVolume) * CDbl(molarity1) > TitrantVolume * Convert.ToDouble(TitrantMolarity) Then
-                    pH = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
+                    potential = 0.68 - 0.0591 * Math.Log10((CDbl(SolutionVolume) * CDbl(molarity1) - TitrantVolume * Convert.ToDouble(TitrantMolarity)) / (TitrantVolume * Convert.ToDouble(TitrantMolarity)))
                 Else
                     ' MnO₄⁻ takes five electrons: 0.0591/5 = 0.01182, with 1.51 V for its couple.
-                    pH = 1.51 - 0.01182 * Math.Log10(CDbl(SolutionVolume) * CDbl(molarity1) / (TitrantVolume * Convert.ToDouble(TitrantMolarity) - CDbl(SolutionVolume) * CDbl(molarity1)))
+                    potential = 1.51 - 0.01182 * Math.Log10(CDbl(SolutionVolume) * CDbl(molarity1) / (TitrantVolume * Convert.ToDouble(TitrantMolarity) - CDbl(SolutionVolume) * CDbl(molarity1)))
                 End If
         End Select
         x = 10 + (TitrantVolume * 18)
         ' Potential maps 0–2 V onto the graph height. x uses TitrantVolume directly, at 18 px per
         ' mL.
-        y = bor1.ActualHeight - 17 - (pH * (bor1.ActualHeight - 25) / 2)
+        y = bor1.ActualHeight - 17 - (potential * (bor1.ActualHeight - 25) / 2)
 
-        PrintpH(Convert.ToString(pH))
+        PrintpH(Convert.ToString(potential))
         With ShowData
-            .Text += TitrantVolume.ToString("00.000") + "    " + pH.ToString("#0.000") + vbNewLine
+            .Text += TitrantVolume.ToString("00.000") + "    " + potential.ToString("#0.000") + vbNewLine
         End With
-        OxDrawCurve(pH)
+        OxDrawCurve(potential)
 
         prevx = x
         prevy = y
@@ -2154,7 +2149,7 @@ Partial Public Class pHMeter1
     '*********************************************************************************************************
     Public Sub DownClick()
         ' Electrodes drop from margin top 3 to 30 at left 127, and the handle to top 25.
-        ' HandelDown_Completed then reads the meter.
+        ' HandleDown_Completed then reads the meter.
         HandleDownAnim.To = New Thickness(0, 25, 0, 0)
         Select Case electrodeType
             Case 0
@@ -2268,7 +2263,7 @@ Partial Public Class pHMeter1
 
         e.Handled = True
     End Sub
-    Private Sub HandelDown_Completed(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub HandleDown_Completed(ByVal sender As Object, ByVal e As EventArgs)
         ' During a titration the up/down button stays hidden once the electrode is down.
         ' Calibration is checked before the reading is shown.
         If IsTitrating Then UpDownButton.Visibility = System.Windows.Visibility.Hidden
@@ -2280,7 +2275,7 @@ Partial Public Class pHMeter1
         PrintpH(MeterReading)
     End Sub
 
-    Private Sub HandelUp_completed(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub HandleUp_Completed(ByVal sender As Object, ByVal e As EventArgs)
         If IsCalibrating = False Then
             ElecButton.Visibility = System.Windows.Visibility.Visible
         End If
@@ -2304,15 +2299,15 @@ Partial Public Class pHMeter1
 
     End Sub
     '*********************************************************************************************************
-    Dim t1 As Date
+    Dim lastElectrodeClick As Date
     ''' <summary>
-    ''' t1 holds the previous click and is shared with pHElec. The test takes the time since that
-    ''' click: a second click within one second opens the help. t1 is then cleared, so the next
-    ''' opening needs two clicks.
+    ''' lastElectrodeClick holds the previous click and is shared with pHElec. The test takes the
+    ''' time since that click: a second click within one second opens the help. lastElectrodeClick
+    ''' is then cleared, so the next opening needs two clicks.
     ''' </summary>
     Private Sub metalElec_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles metalElec.MouseLeftButtonDown
-        If t1 <> Nothing Then
-            If (Now - t1).TotalSeconds < 1 Then
+        If lastElectrodeClick <> Nothing Then
+            If (Now - lastElectrodeClick).TotalSeconds < 1 Then
                 locked = True
                 If metallicElecHelpCanvas.Visibility = System.Windows.Visibility.Visible Then
                     Exit Sub
@@ -2321,27 +2316,27 @@ Partial Public Class pHMeter1
                 Panel.SetZIndex(pHelecHelp, 12)
                 metallicElecHelpCanvas.IsOpen = True
                 e.Handled = True
-                t1 = Nothing
+                lastElectrodeClick = Nothing
                 Exit Sub
             End If
         End If
-        t1 = Now
+        lastElectrodeClick = Now
     End Sub
 
     Private Sub pHElec_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles pHElec.MouseLeftButtonDown
-        If t1 <> Nothing Then
-            If (Now - t1).TotalSeconds < 1 Then
+        If lastElectrodeClick <> Nothing Then
+            If (Now - lastElectrodeClick).TotalSeconds < 1 Then
 
                 locked = True
                 Panel.SetZIndex(Me, 12)
                 Panel.SetZIndex(pHelecHelp, 12)
                 pHelecHelp.IsOpen = True
                 e.Handled = True
-                t1 = Nothing
+                lastElectrodeClick = Nothing
                 Exit Sub
             End If
         End If
-        t1 = Now
+        lastElectrodeClick = Now
     End Sub
     '*********************************************************************************************************
     Private Sub HelpCloseButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles HelpCloseButton.MouseDown
@@ -2379,7 +2374,7 @@ Partial Public Class pHMeter1
         lbl2.Visibility = System.Windows.Visibility.Visible
 
     End Sub
-    Private Sub CloseHelp1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CloseHelp.MouseDown
+    Private Sub CloseHelp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CloseHelp.MouseDown
         Panel.SetZIndex(Me, 4)
         pHelecHelp.IsOpen = False
         locked = False
